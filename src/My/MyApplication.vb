@@ -1,0 +1,4 @@
+Namespace My
+    Partial Class MyApplication
+    End Class
+End Namespace
