@@ -48,12 +48,13 @@ Public Class FrmMain
     End Sub
 
     Private Sub FrmMain_Disposed(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Disposed
-        Btn_Exit_Job()
+        ' Ends here rather than in Btn_Exit_Job, whose FrmMain.Close() would make and close a new
+        ' default instance of this disposed form, and so on without end.
+        End
     End Sub
 
     Private Sub FrmMain_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        ' On this path no Init step runs, but Disposed still calls Btn_Exit_Job, so that job must
-        ' cope with an uninitialised form.
+        ' On this path no Init step runs; Disposed then ends the program.
         If PrevInstance() Then
             Me.Close()
             Exit Sub
