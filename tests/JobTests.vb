@@ -1,7 +1,3 @@
-Imports System.Diagnostics
-Imports System.Windows.Forms
-Imports DeviceStandIn
-
 ''' <summary>
 ''' The jobs a user starts from the window, each through the form's own handlers. Runs in name
 ''' order: the detail box is read before the Write job stores a destination.
@@ -26,6 +22,16 @@ Public Class JobTests
                           Ui.Form.MaskedTxtIp.Text = ip
                           Ui.Form.BtnWrite.PerformClick()
                       End Sub)
+    End Function
+
+    ''' <summary>Presses Write for a stand-in on this machine; returns the one box shown.</summary>
+    Private Shared Function WriteTo(ByVal device As Device) As String
+        device.Start()
+        Try
+            Return Write("127.000.000.001").Single()
+        Finally
+            device.Stop()
+        End Try
     End Function
 
     Private Shared Sub AssertButtonsBack()
@@ -77,25 +83,14 @@ Public Class JobTests
     <Fact>
     Public Sub F_WriteToAnotherDeviceKindShowsTargetBox()
         Dim device As New Device("TX", 41)
-        device.Start()
-        Try
-            Assert.StartsWith(BOX_TARGET, Write("127.000.000.001").Single())
-        Finally
-            device.Stop()
-        End Try
+        Assert.StartsWith(BOX_TARGET, WriteTo(device))
         AssertButtonsBack()
         Assert.All(device.MainCpuFlash.Read(&H80000, 1024), Sub(b) Assert.Equal(&HFF, b))
     End Sub
 
     <Fact>
     Public Sub G_WriteToAnUnknownChannelPlanShowsUpdateBox()
-        Dim device As New Device("RX", CH_PLAN_CE36)
-        device.Start()
-        Try
-            Assert.StartsWith(BOX_UPDATE, Write("127.000.000.001").Single())
-        Finally
-            device.Stop()
-        End Try
+        Assert.StartsWith(BOX_UPDATE, WriteTo(New Device("RX", CH_PLAN_CE36)))
         AssertButtonsBack()
         Assert.EndsWith("Destination: Nothing", DetailBox())
     End Sub
@@ -103,12 +98,7 @@ Public Class JobTests
     <Fact>
     Public Sub H_WriteUpdatesEveryImageAndTheDestination()
         Dim device As New Device("RX", CH_PLAN_U1416)
-        device.Start()
-        Try
-            Assert.StartsWith(BOX_COMPLETE, Write("127.000.000.001").Single())
-        Finally
-            device.Stop()
-        End Try
+        Assert.StartsWith(BOX_COMPLETE, WriteTo(device))
         AssertButtonsBack()
         Images.AssertHolds(device.MainCpuFlash, TYPE_MAIN_CPU)
         Images.AssertHolds(device.RxEeprom, TYPE_CH_PLAN_U1424)

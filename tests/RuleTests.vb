@@ -1,9 +1,3 @@
-Imports System.Net
-Imports System.Net.Sockets
-Imports System.Reflection
-Imports System.Threading
-Imports System.Threading.Tasks
-
 ''' <summary>The page builders in modUpdate, through the private functions that the updates call.</summary>
 Public Class ImageBuilderTests
 

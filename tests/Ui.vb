@@ -1,9 +1,3 @@
-Imports System.Reflection
-Imports System.Threading
-Imports System.Windows.Forms
-Imports Xunit.Abstractions
-Imports Xunit.Sdk
-
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 <Assembly: TestCaseOrderer("Tests.ByName", "Tests")>
 
@@ -62,7 +56,7 @@ Module Ui
     End Function
 
     Private Sub CloseBoxes(ByVal boxes As List(Of String))
-        For Each box As Form In Application.OpenForms.Cast(Of Form).ToList()
+        For Each box As System.Windows.Forms.Form In Application.OpenForms.Cast(Of System.Windows.Forms.Form).ToList()
             If box.GetType().Name = "MessageBoxForm" Then
                 boxes.Add(CStr(box.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(box)))
                 box.Close()

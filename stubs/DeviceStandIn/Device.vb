@@ -1,9 +1,6 @@
 ' STAND-IN for the network device that the updater writes, not the device itself. It listens on
 ' 127.0.0.1 port 50000, answers the commands that modCommand sends in the packet layout that
 ' modEthernet reads, and keeps the device's flash and EEPROM in memory.
-Imports System.Net
-Imports System.Net.Sockets
-Imports System.Threading
 
 Public Class Device
 
