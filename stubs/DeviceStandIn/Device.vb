@@ -96,13 +96,12 @@ Public Class Device
     End Function
 
     ''' <summary>
-    ''' body holds the category, the command and its parameters. Returns the status; data is
-    ''' what follows it in the reply.
+    ''' p holds the category, the command and its parameters. Returns the status; data is what
+    ''' follows it in the reply.
     ''' </summary>
-    Private Function Execute(ByVal body() As Byte, ByRef data() As Byte) As Byte
-        Dim p() As Byte = body
+    Private Function Execute(ByVal p() As Byte, ByRef data() As Byte) As Byte
         Dim blockPage As Long = If(p.Length >= 5, p(2) * &H10000L + p(3) * 256L + p(4), 0)
-        Dim word As Long = If(p.Length >= 6, p(2) * &H1000000L + p(3) * &H10000L + p(4) * 256L + p(5), 0)
+        Dim mainAddress As Long = If(p.Length >= 6, p(2) * &H1000000L + p(3) * &H10000L + p(4) * 256L + p(5), 0)
         Dim eepromAddress As Long = If(p.Length >= 4, p(2) * 256L + p(3), 0)
 
         Select Case p(0) * 256 + p(1)
@@ -136,11 +135,11 @@ Public Class Device
                 MainCpuFlash.EraseRange(p(2) * &H10000L, &H10000)
                 Log("main CPU sector erase", p(2) * &H10000L, &H10000)
             Case &H501
-                MainCpuFlash.Write(word, p, 6, p.Length - 6)
-                Log("main CPU page write", word, p.Length - 6)
+                MainCpuFlash.Write(mainAddress, p, 6, p.Length - 6)
+                Log("main CPU page write", mainAddress, p.Length - 6)
             Case &H502
-                data = MainCpuFlash.Read(word, 1024)
-                Log("main CPU page read", word, 1024)
+                data = MainCpuFlash.Read(mainAddress, 1024)
+                Log("main CPU page read", mainAddress, 1024)
             Case &H505 : Log("main CPU reboot", 0, 0)
             Case &H506 : Log("main CPU enter self program", 0, 0)
             Case &H507
