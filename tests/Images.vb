@@ -4,11 +4,16 @@
 ''' </summary>
 Module Images
 
-    Public Function Records(ByVal type As Integer) As Dictionary(Of Long, Byte)
+    ''' <summary>The image's lines, as modFile.ReadResource gives them to the updates.</summary>
+    Public Function Sample(ByVal type As Integer) As String()
         Dim lines() As String = Nothing
         Assert.True(CBool(modFile.ReadResource(type, lines)))
+        Return lines
+    End Function
+
+    Public Function Records(ByVal type As Integer) As Dictionary(Of Long, Byte)
         Dim map As New Dictionary(Of Long, Byte)
-        For Each line As String In lines
+        For Each line As String In Sample(type)
             Dim address As Long
             Dim data As String
             If line.StartsWith("S3") Then

@@ -5,12 +5,6 @@ Public Class ImageBuilderTests
         Return GetType(modUpdate).GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Static).Invoke(Nothing, args)
     End Function
 
-    Private Shared Function Sample(ByVal type As Integer) As String()
-        Dim lines() As String = Nothing
-        modFile.ReadResource(type, lines)
-        Return lines
-    End Function
-
     ''' <summary>Runs a builder on pages seeded as the update seeds them; Nothing if it fails.</summary>
     Private Shared Function Build(ByVal builder As String, ByVal lines() As String, ByVal pageCount As Integer, ByVal pageSize As Integer) As T_DATA()
         Dim pages(pageCount - 1) As T_DATA
@@ -35,7 +29,7 @@ Public Class ImageBuilderTests
 
     <Fact>
     Public Sub MainCpuPagesFollowTheRecordsAndNeedS0AndS7()
-        Dim lines() As String = Sample(TYPE_MAIN_CPU)
+        Dim lines() As String = Images.Sample(TYPE_MAIN_CPU)
         Dim count As Integer = CInt(Invoke("getDataSizeFromMotFile", {lines}))
         Assert.Equal(3, count)
         ' The count has one page to spare when the data ends on a page boundary; it stays blank.
@@ -53,7 +47,7 @@ Public Class ImageBuilderTests
 
     <Fact>
     Public Sub FpgaPagesTakeTheLinearBaseAndFlushThePartPageAtTheEnd()
-        Dim lines() As String = Sample(TYPE_FPGA)
+        Dim lines() As String = Images.Sample(TYPE_FPGA)
         AssertPages(Build("makeFpgaCfgData", lines, 1, 256), {0, &H100}, Images.Records(TYPE_FPGA), 0, &HFF)
         lines(0) = ":020000040001F9"
         AssertPages(Build("makeFpgaCfgData", lines, 1, 256), {&H10000, &H10100}, Images.Records(TYPE_FPGA), &H10000, &HFF)
@@ -61,7 +55,7 @@ Public Class ImageBuilderTests
 
     <Fact>
     Public Sub RemoteCpuPagesAreIndexedByAddressFromZero()
-        AssertPages(Build("makeRmCpuData", Sample(TYPE_RM_CPU), 1, 256), {0, &H100}, Images.Records(TYPE_RM_CPU), 0, &HFF)
+        AssertPages(Build("makeRmCpuData", Images.Sample(TYPE_RM_CPU), 1, 256), {0, &H100}, Images.Records(TYPE_RM_CPU), 0, &HFF)
         ' A record high up allocates every page below it, blank.
         Dim pages() As T_DATA = Build("makeRmCpuData", {":02030000ABCD83", ":00000001FF"}, 1, 256)
         Assert.Equal({0L, &H100L, &H200L, &H300L}, pages.Select(Function(p) p.address).ToArray())
@@ -71,7 +65,7 @@ Public Class ImageBuilderTests
 
     <Fact>
     Public Sub ChannelPlanPagesStayBetween200AndFFF()
-        Dim lines() As String = Sample(TYPE_CH_PLAN_CE3338)
+        Dim lines() As String = Images.Sample(TYPE_CH_PLAN_CE3338)
         AssertPages(Build("makeChPlanData", lines, 1, 32), {&H200, &H220, &H240}, Images.Records(TYPE_CH_PLAN_CE3338), 0, &HFF)
 
         Dim data As String = "000102030405060708090A0B0C0D0E0F"
