@@ -131,6 +131,9 @@ Module modBtn
         Exit Sub
 
 PROC_ERR:
+        ' A step that fails after connecting leaves the connection open; it is closed here.
+        If IsConnect() Then Call DisconnectTarget()
+
         Call ControlReadOnlyTextBox(False)
 
         Call PutProgressBarMsg("")

@@ -26,6 +26,7 @@ Module modEthernet
         tmpIp = TrimStrIp(FrmMain.MaskedTxtIp.Text)
         ipAddress = System.Net.IPAddress.Parse(tmpIp)
         portNumber = 50000
+        If IsConnect() Then objTcpClient.Close()
         objTcpClient = New TcpClient
         Do
             ' Keeps the form responsive during ping retries and waits.
@@ -49,8 +50,11 @@ Module modEthernet
                 End Try
             End With
         Loop
+        ping.Dispose()
         Return True
 ConnectErr:
+        objTcpClient.Close()
+        ping.Dispose()
         Return False
     End Function
 
@@ -106,13 +110,19 @@ CheckErr:
                 Application.DoEvents()
                 Select Case step1
                     Case 0
-                        rcvOneSize = .Read(pRcvData, 0, GET_RCV_SIZE)
-                        If rcvOneSize = GET_RCV_SIZE Then
+                        ' A header that arrives in pieces is gathered at scnt, which starts the
+                        ' body count at 0 again once the header is whole.
+                        rcvOneSize = .Read(pRcvData, scnt, GET_RCV_SIZE - scnt)
+                        scnt += rcvOneSize
+                        If scnt = GET_RCV_SIZE Then
                             ' Bytes 2 and 3 give the body length, high byte first. For example, 1
                             ' and 4 give 260, so pRcvSize becomes 264.
                             totalSize = CInt(pRcvData(2) * 256 + pRcvData(3))
+                            scnt = 0
                             step1 = 1
                         End If
+                        ' Read returns 0 only when the peer has closed the connection.
+                        If rcvOneSize = 0 Then GoTo RcvErr
 
                     Case 1
                         rcvOneSize = .Read(pRcvData, GET_RCV_SIZE + scnt, totalSize - scnt)
@@ -122,6 +132,7 @@ CheckErr:
                             pRcvSize = GET_RCV_SIZE + totalSize
                             Exit Do
                         End If
+                        If rcvOneSize = 0 Then GoTo RcvErr
 
                 End Select
 

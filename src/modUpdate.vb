@@ -190,6 +190,10 @@ e:
         On Error GoTo e
         datMax = UBound(ptData(UBound(ptData)).data)
         ptData(0).size = 256
+        ' Bytes the file does not name read &HFF on the caller's first page too, as on pages added below.
+        For dOfs = 0 To 255
+            ptData(0).data(dOfs) = &HFF
+        Next dOfs
 
         For i = 0 To UBound(strFile)
             Line = strFile(i)
@@ -601,12 +605,11 @@ e:
 
         makeMainCpuData = sRecord
 
-        ' ORs the A-block into every page whose masked address equals its own. Both loops stop one
-        ' short of the upper bound, so the last page and the last byte of each page are never
-        ' merged.
-        For i = 0 To UBound(ptData) - 1
+        ' ORs the A-block into every page whose masked address equals its own, up to the last page
+        ' and the last byte of each page.
+        For i = 0 To UBound(ptData)
             If (tBlockdat.address = ptData(i).address) Then
-                For j = 0 To UBound(ptData(i).data) - 1
+                For j = 0 To UBound(ptData(i).data)
                     ptData(i).data(j) = ptData(i).data(j) Or tBlockdat.data(j)
                 Next j
             End If

@@ -46,6 +46,24 @@ Public Class ImageBuilderTests
     End Sub
 
     <Fact>
+    Public Sub MainCpuABlockIsOredIntoItsPageUpToTheLastByte()
+        Dim block() As String = {"S315AC0803008080808080808080808080808080808033", "S315AC0803F08080808080808080808080808080808043"}
+        Dim lines() As String = Images.Sample(TYPE_MAIN_CPU)
+        Dim image As Dictionary(Of Long, Byte) = Images.Records(TYPE_MAIN_CPU)
+        For Each address As Long In image.Keys.Where(Function(a) (a >= &H80300 AndAlso a < &H80310) OrElse a >= &H803F0 AndAlso a < &H80400).ToList()
+            image(address) = image(address) Or CByte(&H80)
+        Next
+        Dim withBlock() As String = lines.Take(lines.Length - 1).Concat(block).Concat({lines.Last()}).ToArray()
+        AssertPages(Build("makeMainCpuData", withBlock, 3, 1024), {&H80000, &H80400, 0}, image, 0, 0)
+
+        ' In a one-page image the block's page is the last page.
+        Dim onePage() As String = {lines(0), lines(1)}.Concat(block).Concat({lines.Last()}).ToArray()
+        Assert.Equal(1, CInt(Invoke("getDataSizeFromMotFile", {onePage})))
+        Dim pages() As T_DATA = Build("makeMainCpuData", onePage, 1, 1024)
+        Assert.Equal({CByte(&H80), CByte(&H80)}, {pages(0).data(&H300), pages(0).data(&H3FF)})
+    End Sub
+
+    <Fact>
     Public Sub FpgaPagesTakeTheLinearBaseAndFlushThePartPageAtTheEnd()
         Dim lines() As String = Images.Sample(TYPE_FPGA)
         AssertPages(Build("makeFpgaCfgData", lines, 1, 256), {0, &H100}, Images.Records(TYPE_FPGA), 0, &HFF)
@@ -99,7 +117,7 @@ End Class
 
 ''' <summary>
 ''' The packet layout of modCommand and its reading in modEthernet, against a peer on this machine
-''' that records each packet and sends each reply in two pieces.
+''' that records each packet and sends each reply in three pieces, the header split, then closes.
 ''' </summary>
 Public Class FramingTests
 
@@ -117,9 +135,11 @@ Public Class FramingTests
                                                 Dim body(head(2) * 256 + head(3) - 1) As Byte
                                                 ReadFull(stream, body)
                                                 sent.Add(head.Concat(body).ToArray())
-                                                stream.Write(reply, 0, 5)
-                                                Thread.Sleep(50)
-                                                stream.Write(reply, 5, reply.Length - 5)
+                                                Dim cuts() As Integer = {0, 2, Math.Min(5, reply.Length), reply.Length}
+                                                For k As Integer = 1 To 3
+                                                    stream.Write(reply, cuts(k - 1), cuts(k) - cuts(k - 1))
+                                                    Thread.Sleep(50)
+                                                Next
                                             Next
                                         End Using
                                     End Sub)
@@ -177,6 +197,18 @@ Public Class FramingTests
         Assert.Equal(CByte((sent(0)(1) + 1) Mod 256), sent(1)(1))
         Assert.Equal(CByte((sent(1)(1) + 1) Mod 256), sent(2)(1))
         Assert.Equal(sent(2)(1), sent(3)(1))
+    End Sub
+
+    <Fact>
+    Public Sub AReplyCutShortByTheClosedConnectionFails()
+        Dim eeprom As New T_DATA With {.address = &H1234}
+        ReDim eeprom.data(31)
+        ' Cut in the header, then in the body.
+        For Each cut As Integer In {2, 9}
+            Dim result As Boolean = True
+            Exchange(New List(Of Byte()) From {Reply(3, 5, &H41, Pattern(32)).Take(cut).ToArray()}, Sub() result = CmdTestReadRxEepromPage(eeprom))
+            Assert.False(result)
+        Next
     End Sub
 
     <Fact>
