@@ -121,8 +121,6 @@ CheckErr:
                             scnt = 0
                             step1 = 1
                         End If
-                        ' Read returns 0 only when the peer has closed the connection.
-                        If rcvOneSize = 0 Then GoTo RcvErr
 
                     Case 1
                         rcvOneSize = .Read(pRcvData, GET_RCV_SIZE + scnt, totalSize - scnt)
@@ -132,9 +130,10 @@ CheckErr:
                             pRcvSize = GET_RCV_SIZE + totalSize
                             Exit Do
                         End If
-                        If rcvOneSize = 0 Then GoTo RcvErr
 
                 End Select
+                ' Short of a whole reply, Read returns 0 only when the peer has closed the connection.
+                If rcvOneSize = 0 Then GoTo RcvErr
 
             Loop
             End With
