@@ -363,15 +363,15 @@ Module modCommand
         ' bytes.
         pktLength = UBound(aPkt)            ' パケット長計算
 
-        aPkt(0) = &H1                                  ' コマンドID
+        aPkt(0) = PACKET_KIND                          ' コマンドID
         aPkt(1) = seqNo                                ' シーケンスNo
 
         ' Big-endian length. A length of 261 (&H0105) is sent as 1 then 5.
         aPkt(2) = (pktLength - 4) \ 256                ' レングス上位
         aPkt(3) = (pktLength - 4) Mod 256              ' レングス下位
 
-        aPkt(4) = &H1                                  ' コマンドIDカテゴリ
-        aPkt(5) = &H0                                  ' コマンドID
+        aPkt(4) = TARGET_FPGA_CFG                      ' コマンドIDカテゴリ
+        aPkt(5) = CMD_CFG_FLASH_TYPE_READ              ' コマンドID
 
         ' パケット送信
         If Not SendEthernetPacket(aPkt, pktLength, aRes, response_size) Then GoTo PROC_ERR
@@ -413,14 +413,14 @@ PROC_ERR:
         ' command, sector, block and page.
         pktLength = UBound(aPkt)            ' パケット長計算
 
-        aPkt(0) = &H1                                  ' コマンドID
+        aPkt(0) = PACKET_KIND                          ' コマンドID
         aPkt(1) = seqNo                                ' シーケンスNo
 
         aPkt(2) = (pktLength - 4) \ 256                ' レングス上位
         aPkt(3) = (pktLength - 4) Mod 256              ' レングス下位
 
-        aPkt(4) = &H1                                  ' コマンドIDカテゴリ
-        aPkt(5) = &H1                                  ' コマンドID
+        aPkt(4) = TARGET_FPGA_CFG                      ' コマンドIDカテゴリ
+        aPkt(5) = CMD_CFG_FLASH_SECTOR_ERASE           ' コマンドID
 
         ' sectorNo must be 0 to 255 to fit this one-byte field.
         aPkt(6) = sectorNo                             ' セクタNo
@@ -460,12 +460,12 @@ PROC_ERR:
         On Error GoTo PROC_ERR
         pktLength = UBound(aPkt)            ' パケット長計算
 
-        aPkt(0) = &H1                                  ' コマンドID
+        aPkt(0) = PACKET_KIND                          ' コマンドID
         aPkt(1) = seqNo                                ' シーケンスNo
         aPkt(2) = (pktLength - 4) \ 256                ' レングス上位
         aPkt(3) = (pktLength - 4) Mod 256              ' レングス下位
-        aPkt(4) = &H1                                  ' コマンドIDカテゴリ
-        aPkt(5) = &H2                                  ' コマンドID
+        aPkt(4) = TARGET_FPGA_CFG                      ' コマンドIDカテゴリ
+        aPkt(5) = CMD_CFG_FLASH_BULK_ERASE             ' コマンドID
 
         ' パケット送信
         If Not SendEthernetPacket(aPkt, pktLength, aRes, response_size) Then GoTo PROC_ERR
@@ -508,14 +508,14 @@ PROC_ERR:
         ' length field is 261.
         dataLength = tWriteData.size + 9        ' データ長計算
 
-        aPkt(0) = &H1                                  ' コマンドID
+        aPkt(0) = PACKET_KIND                          ' コマンドID
         aPkt(1) = seqNo                                ' シーケンスNo
 
         aPkt(2) = (dataLength - 4) \ 256               ' レングス上位
         aPkt(3) = (dataLength - 4) Mod 256             ' レングス下位
 
-        aPkt(4) = &H1                                  ' コマンドIDカテゴリ
-        aPkt(5) = &H3                                  ' コマンドID
+        aPkt(4) = TARGET_FPGA_CFG                      ' コマンドIDカテゴリ
+        aPkt(5) = CMD_CFG_FLASH_PAGE_PROGRAM           ' コマンドID
 
         ' The address bits above the low 16 form the block byte, and the low 16 bits become the
         ' two page bytes. Example: &H012345 gives block 1, then &H23 and &H45. The address must
@@ -569,14 +569,14 @@ PROC_ERR:
         nAddress = ptReadData.address           ' アドレス一時格納
         pktLength = UBound(aPkt)                ' パケット長計算
 
-        aPkt(0) = &H1                                  ' コマンドID
+        aPkt(0) = PACKET_KIND                          ' コマンドID
         aPkt(1) = seqNo                                ' シーケンスNo
 
         aPkt(2) = (pktLength - 4) \ 256                ' レングス上位
         aPkt(3) = (pktLength - 4) Mod 256              ' レングス下位
 
-        aPkt(4) = &H1                                  ' コマンドIDカテゴリ
-        aPkt(5) = &H4                                  ' コマンドID
+        aPkt(4) = TARGET_FPGA_CFG                      ' コマンドIDカテゴリ
+        aPkt(5) = CMD_CFG_FLASH_PAGE_READ              ' コマンドID
 
         aPkt(6) = nAddress \ (256 * 256)               ' ブロックNo
         nAddress = nAddress Mod (256 * 256)
@@ -625,14 +625,14 @@ PROC_ERR:
 
         pktLength = UBound(aPkt)            ' パケット長計算
 
-        aPkt(0) = &H1                                 ' コマンドID
+        aPkt(0) = PACKET_KIND                         ' コマンドID
         aPkt(1) = seqNo                               ' シーケンスNo
 
         aPkt(2) = (pktLength - 4) \ 256               ' レングス上位
         aPkt(3) = (pktLength - 4) Mod 256             ' レングス下位
 
-        aPkt(4) = &H2                                 ' コマンドIDカテゴリ
-        aPkt(5) = &H0                                 ' コマンドID
+        aPkt(4) = TARGET_RM_FLASH                     ' コマンドIDカテゴリ
+        aPkt(5) = CMD_RM_CPU_TYPE_READ                ' コマンドID
 
         ' パケット送信
         If Not SendEthernetPacket(aPkt, pktLength, aRes, response_size) Then GoTo PROC_ERR
@@ -669,14 +669,14 @@ PROC_ERR:
 
         pktLength = UBound(aPkt)            ' パケット長計算
 
-        aPkt(0) = &H1                                 ' コマンドID
+        aPkt(0) = PACKET_KIND                         ' コマンドID
         aPkt(1) = seqNo                               ' シーケンスNo
 
         aPkt(2) = (pktLength - 4) \ 256               ' レングス上位
         aPkt(3) = (pktLength - 4) Mod 256             ' レングス下位
 
-        aPkt(4) = &H2                                 ' コマンドIDカテゴリ
-        aPkt(5) = &H1                                 ' コマンドID
+        aPkt(4) = TARGET_RM_FLASH                     ' コマンドIDカテゴリ
+        aPkt(5) = CMD_RM_FLASH_BULK_ERASE             ' コマンドID
 
         ' パケット送信
         If Not SendEthernetPacket(aPkt, pktLength, aRes, response_size) Then GoTo PROC_ERR
@@ -719,14 +719,14 @@ PROC_ERR:
         ' field 261. tWriteData.size is not consulted.
         pktLength = UBound(aPkt)                    ' パケット長計算
 
-        aPkt(0) = &H1                                 ' コマンドID
+        aPkt(0) = PACKET_KIND                         ' コマンドID
         aPkt(1) = seqNo                               ' シーケンスNo
 
         aPkt(2) = (pktLength - 4) \ 256               ' レングス上位
         aPkt(3) = (pktLength - 4) Mod 256             ' レングス下位
 
-        aPkt(4) = &H2                                 ' コマンドIDカテゴリ
-        aPkt(5) = &H2                                 ' コマンドID
+        aPkt(4) = TARGET_RM_FLASH                     ' コマンドIDカテゴリ
+        aPkt(5) = CMD_RM_FLASH_PAGE_PROGRAM           ' コマンドID
 
         ' Same block and page split as CmdCfgFlashPageProgram. The address must stay below
         ' &H1000000.
@@ -778,14 +778,14 @@ PROC_ERR:
 
         pktLength = UBound(aPkt)                    ' パケット長計算
 
-        aPkt(0) = &H1                                 ' コマンドID
+        aPkt(0) = PACKET_KIND                         ' コマンドID
         aPkt(1) = seqNo                               ' シーケンスNo
 
         aPkt(2) = (pktLength - 4) \ 256               ' レングス上位
         aPkt(3) = (pktLength - 4) Mod 256             ' レングス下位
 
-        aPkt(4) = &H2                                 ' コマンドIDカテゴリ
-        aPkt(5) = &H3                                 ' コマンドID
+        aPkt(4) = TARGET_RM_FLASH                     ' コマンドIDカテゴリ
+        aPkt(5) = CMD_RM_FLASH_PAGE_READ              ' コマンドID
 
         aPkt(6) = nAddress \ (256 * 256)              ' ブロックNo
         nAddress = nAddress Mod (256 * 256)
@@ -837,14 +837,14 @@ PROC_ERR:
 
         pktLength = UBound(aPkt)                    ' パケット長計算
 
-        aPkt(0) = &H1                               ' コマンドID
+        aPkt(0) = PACKET_KIND                       ' コマンドID
         aPkt(1) = seqNo                             ' シーケンスNo
 
         aPkt(2) = (pktLength - 4) \ 256             ' レングス上位
         aPkt(3) = (pktLength - 4) Mod 256           ' レングス下位
 
-        aPkt(4) = &H3                               ' コマンドIDカテゴリ
-        aPkt(5) = &H0                               ' コマンドID
+        aPkt(4) = TARGET_TEST                       ' コマンドIDカテゴリ
+        aPkt(5) = CMD_TEST_READ_MAIN_CPU_VERSION    ' コマンドID
 
         ' パケット送信
         If Not SendEthernetPacket(aPkt, pktLength, aRes, response_size) Then GoTo PROC_ERR
@@ -896,14 +896,14 @@ PROC_ERR:
 
         pktLength = UBound(aPkt)                    ' パケット長計算
 
-        aPkt(0) = &H1                                 ' コマンドID
+        aPkt(0) = PACKET_KIND                         ' コマンドID
         aPkt(1) = seqNo                               ' シーケンスNo
 
         aPkt(2) = (pktLength - 4) \ 256               ' レングス上位
         aPkt(3) = (pktLength - 4) Mod 256             ' レングス下位
 
-        aPkt(4) = &H3                                 ' コマンドIDカテゴリ
-        aPkt(5) = &H5                                 ' コマンドID
+        aPkt(4) = TARGET_TEST                         ' コマンドIDカテゴリ
+        aPkt(5) = CMD_TEST_READ_RX_EEPROM_PAGE        ' コマンドID
 
         ' Two-byte address, high byte first. The address must stay below &H10000.
         aPkt(6) = nAddress \ (256)                    ' アドレス
@@ -955,14 +955,14 @@ PROC_ERR:
         ' length field is 36.
         pktLength = UBound(aPkt)                    ' パケット長計算
 
-        aPkt(0) = &H1                                 ' コマンドID
+        aPkt(0) = PACKET_KIND                         ' コマンドID
         aPkt(1) = seqNo                               ' シーケンスNo
 
         aPkt(2) = (pktLength - 4) \ 256               ' レングス上位
         aPkt(3) = (pktLength - 4) Mod 256             ' レングス下位
 
-        aPkt(4) = &H3                                 ' コマンドIDカテゴリ
-        aPkt(5) = &H6                                 ' コマンドID
+        aPkt(4) = TARGET_TEST                         ' コマンドIDカテゴリ
+        aPkt(5) = CMD_TEST_WRITE_RX_EEPROM_PAGE       ' コマンドID
 
         aPkt(6) = nAddress \ (256)                    ' アドレス
         aPkt(7) = nAddress Mod (256)
@@ -1009,14 +1009,14 @@ PROC_ERR:
         ' command and sector group.
         pktLength = UBound(aPkt)                    ' パケット長計算
 
-        aPkt(0) = &H1                               ' コマンドID
+        aPkt(0) = PACKET_KIND                       ' コマンドID
         aPkt(1) = seqNo                             ' シーケンスNo
 
         aPkt(2) = (pktLength - 4) \ 256             ' レングス上位
         aPkt(3) = (pktLength - 4) Mod 256           ' レングス下位
 
-        aPkt(4) = &H5                               ' コマンドIDカテゴリ
-        aPkt(5) = &H0                               ' コマンドID
+        aPkt(4) = TARGET_MAIN_CPU                   ' コマンドIDカテゴリ
+        aPkt(5) = CMD_MAIN_CPU_FLASH_SECTOR_ERASE   ' コマンドID
 
         aPkt(6) = sectorArea                        ' フラッシュアドレス
 
@@ -1068,14 +1068,14 @@ PROC_ERR:
         ' are filled and sent.
         ReDim aPkt(dataLength)
 
-        aPkt(0) = &H1                                  ' コマンドID
+        aPkt(0) = PACKET_KIND                          ' コマンドID
         aPkt(1) = seqNo                                ' シーケンスNo
 
         aPkt(2) = (dataLength - 4) \ 256               ' レングス
         aPkt(3) = (dataLength - 4) Mod 256             ' レングス下位
 
-        aPkt(4) = &H5                                  ' コマンドIDカテゴリ
-        aPkt(5) = &H1                                  ' コマンドID
+        aPkt(4) = TARGET_MAIN_CPU                      ' コマンドIDカテゴリ
+        aPkt(5) = CMD_MAIN_CPU_FLASH_PAGE_WRITE        ' コマンドID
 
         ' Four-byte big-endian address. Example: &H00012345 is sent as 0, 1, &H23, &H45. The top
         ' byte must come out as 0 to 255.
@@ -1130,14 +1130,14 @@ PROC_ERR:
         ' command and the four address bytes.
         pktLength = UBound(aPkt)                    ' パケット長計算
 
-        aPkt(0) = &H1                                  ' コマンドID
+        aPkt(0) = PACKET_KIND                          ' コマンドID
         aPkt(1) = seqNo                                ' シーケンスNo
 
         aPkt(2) = (pktLength - 4) \ 256                ' レングス上位
         aPkt(3) = (pktLength - 4) Mod 256              ' レングス下位
 
-        aPkt(4) = &H5                                  ' コマンドIDカテゴリ
-        aPkt(5) = &H2                                  ' コマンドID
+        aPkt(4) = TARGET_MAIN_CPU                      ' コマンドIDカテゴリ
+        aPkt(5) = CMD_MAIN_CPU_FLASH_PAGE_READ         ' コマンドID
 
         aPkt(6) = nAddress \ (256 * 256 * 256)         ' フラッシュアドレス
         nAddress = nAddress Mod (256 * 256 * 256)
@@ -1226,14 +1226,14 @@ PROC_ERR:
 
         pktLength = UBound(aPkt)                    ' パケット長計算
 
-        aPkt(0) = &H1                               ' コマンドID
+        aPkt(0) = PACKET_KIND                       ' コマンドID
         aPkt(1) = seqNo                             ' シーケンスNo
 
         aPkt(2) = (pktLength - 4) \ 256             ' レングス上位
         aPkt(3) = (pktLength - 4) Mod 256           ' レングス下位
 
-        aPkt(4) = &H5                               ' コマンドIDカテゴリ
-        aPkt(5) = &H5                               ' コマンドID
+        aPkt(4) = TARGET_MAIN_CPU                   ' コマンドIDカテゴリ
+        aPkt(5) = CMD_MAIN_CPU_REBOOT_REQUEST       ' コマンドID
 
         ' パケット送信
         If Not SendEthernetPacket(aPkt, pktLength, aRes, response_size) Then GoTo PROC_ERR
@@ -1271,14 +1271,14 @@ PROC_ERR:
         ' This command must be acknowledged before BootEntryJob closes the connection.
         pktLength = UBound(aPkt)                    ' パケット長計算
 
-        aPkt(0) = &H1                               ' コマンドID
+        aPkt(0) = PACKET_KIND                       ' コマンドID
         aPkt(1) = seqNo                             ' シーケンスNo
 
         aPkt(2) = (pktLength - 4) \ 256             ' レングス上位
         aPkt(3) = (pktLength - 4) Mod 256           ' レングス下位
 
-        aPkt(4) = &H5                               ' コマンドIDカテゴリ
-        aPkt(5) = &H6                               ' コマンドID
+        aPkt(4) = TARGET_MAIN_CPU                   ' コマンドIDカテゴリ
+        aPkt(5) = CMD_MAIN_CPU_ENTER_SELF_PROGRAM   ' コマンドID
 
         ' パケット送信
         If Not SendEthernetPacket(aPkt, pktLength, aRes, response_size) Then GoTo PROC_ERR
@@ -1316,14 +1316,14 @@ PROC_ERR:
 
         pktLength = UBound(aPkt)                    ' パケット長計算
 
-        aPkt(0) = &H1                               ' コマンドID
+        aPkt(0) = PACKET_KIND                       ' コマンドID
         aPkt(1) = seqNo                             ' シーケンスNo
 
         aPkt(2) = (pktLength - 4) \ 256             ' レングス上位
         aPkt(3) = (pktLength - 4) Mod 256           ' レングス下位
 
-        aPkt(4) = &H5                               ' コマンドIDカテゴリ
-        aPkt(5) = &H7                               ' コマンドID
+        aPkt(4) = TARGET_MAIN_CPU                   ' コマンドIDカテゴリ
+        aPkt(5) = CMD_MAIN_CPU_BOOT_VERSION_INFO    ' コマンドID
 
         ' パケット送信
         If Not SendEthernetPacket(aPkt, pktLength, aRes, response_size) Then GoTo PROC_ERR
