@@ -29,7 +29,7 @@ Module modUpdate
         On Error GoTo e
         ' Every page appended later gets the same capacity as the one the caller allocated.
         datMax = UBound(ptData(UBound(ptData)).data)
-        ptData(0).size = 256
+        ptData(0).size = CFG_PAGE_SIZE
 
         For i = 0 To UBound(strFile)
             My.Application.DoEvents()
@@ -56,7 +56,7 @@ Module modUpdate
 
                     ' A page closes after 256 stored bytes, not on an address change. Data records
                     ' must therefore run contiguously for the page addresses to be right.
-                    If dataCnt = 256 Then
+                    If dataCnt = CFG_PAGE_SIZE Then
                         dataCnt = 0
                         ' allocCnt still holds the address of the byte just stored, so subtracting
                         ' 255 gives the page start. Example: base 0x0005 and last byte 0x00FF give
@@ -71,7 +71,7 @@ Module modUpdate
                         Next
                         ReDim Preserve ptData(UBound(ptData) + 1)
                         ReDim Preserve ptData(UBound(ptData)).data(datMax)
-                        ptData(UBound(ptData)).size = 256
+                        ptData(UBound(ptData)).size = CFG_PAGE_SIZE
                     End If
                     allocCnt = allocCnt + 1
                 Next
@@ -100,8 +100,8 @@ e:
 
         On Error GoTo e
         Call modProgressBar.SetProgressBarValue(0)
-        Call modProgressBar.ControlBarStyleProgressBar(1)
-        Call modLbl.PutProgressBarMsg("FPGA Update :" & vbCrLf & "Erasing old data ...")
+        Call modProgressBar.ControlBarStyleProgressBar(STYLE_BLOCKS)
+        Call modLbl.PutProgressBarMsg(UPDATE_MSG_TYPE_FPGA & vbCrLf & UPDATE_MSG_ERASE)
 
         ' Any Exit Function before the True assignment returns False.
         If CmdCfgFlashTypeRead() = False Then
@@ -109,12 +109,12 @@ e:
         End If
 
         ' Sectors 0 to 15 are erased in full, whatever the size of the data.
-        For i = 0 To 15
+        For i = START_SECTOR_NUMBER To END_SECTOR_NUMBER
             My.Application.DoEvents()
             If CmdCfgFlashSectorErase(i) = False Then
                 Exit Function
             End If
-            Call modProgressBar.SetProgressBarValue(i / 15 * 100)
+            Call modProgressBar.SetProgressBarValue(i / END_SECTOR_NUMBER * 100)
         Next
 
         eraseFpgaCfg = True
@@ -129,8 +129,8 @@ e:
 
         On Error GoTo e
         Call modProgressBar.SetProgressBarValue(0)
-        Call modProgressBar.ControlBarStyleProgressBar(1)
-        Call modLbl.PutProgressBarMsg("FPGA Update :" & vbCrLf & "Writing update data ...")
+        Call modProgressBar.ControlBarStyleProgressBar(STYLE_BLOCKS)
+        Call modLbl.PutProgressBarMsg(UPDATE_MSG_TYPE_FPGA & vbCrLf & UPDATE_MSG_WRITE)
 
         For i = 0 To UBound(tWriteData)
             My.Application.DoEvents()
@@ -152,8 +152,8 @@ e:
 
         On Error GoTo e
         Call modProgressBar.SetProgressBarValue(0)
-        Call modProgressBar.ControlBarStyleProgressBar(1)
-        Call modLbl.PutProgressBarMsg("FPGA Update :" & vbCrLf & "Reading update data ...")
+        Call modProgressBar.ControlBarStyleProgressBar(STYLE_BLOCKS)
+        Call modLbl.PutProgressBarMsg(UPDATE_MSG_TYPE_FPGA & vbCrLf & UPDATE_MSG_READ)
 
         For i = 0 To UBound(ptReadData)
             My.Application.DoEvents()
@@ -189,7 +189,7 @@ e:
 
         On Error GoTo e
         datMax = UBound(ptData(UBound(ptData)).data)
-        ptData(0).size = 256
+        ptData(0).size = RM_CPU_PAGE_SIZE
         ' Bytes the file does not name read &HFF on the caller's first page too, as on pages added below.
         For dOfs = 0 To 255
             ptData(0).data(dOfs) = &HFF
@@ -217,7 +217,7 @@ e:
                     Do Until (UBound(ptData) >= Address \ 256)
                         ReDim Preserve ptData(UBound(ptData) + 1)
                         ReDim Preserve ptData(UBound(ptData)).data(datMax)
-                        ptData(UBound(ptData)).size = 256
+                        ptData(UBound(ptData)).size = RM_CPU_PAGE_SIZE
 
                         For dOfs = 0 To 255
                             ptData(UBound(ptData)).data(dOfs) = &HFF
@@ -245,8 +245,8 @@ e:
     Private Function eraseRmCpu() As Boolean
         On Error GoTo e
         Call modProgressBar.SetProgressBarValue(0)
-        Call modProgressBar.ControlBarStyleProgressBar(1)
-        Call modLbl.PutProgressBarMsg("Remote CPU Update :" & vbCrLf & "Erasing old data ...")
+        Call modProgressBar.ControlBarStyleProgressBar(STYLE_BLOCKS)
+        Call modLbl.PutProgressBarMsg(UPDATE_MSG_TYPE_RM_CPU & vbCrLf & UPDATE_MSG_ERASE)
 
         If CmdRmCpuTypeRead() = False Then
             Exit Function
@@ -271,8 +271,8 @@ e:
 
         On Error GoTo e
         Call modProgressBar.SetProgressBarValue(0)
-        Call modProgressBar.ControlBarStyleProgressBar(1)
-        Call modLbl.PutProgressBarMsg("Remote CPU Update :" & vbCrLf & "Writing update data ...")
+        Call modProgressBar.ControlBarStyleProgressBar(STYLE_BLOCKS)
+        Call modLbl.PutProgressBarMsg(UPDATE_MSG_TYPE_RM_CPU & vbCrLf & UPDATE_MSG_WRITE)
 
         For i = 0 To UBound(tWriteData)
             My.Application.DoEvents()
@@ -294,8 +294,8 @@ e:
 
         On Error GoTo e
         Call modProgressBar.SetProgressBarValue(0)
-        Call modProgressBar.ControlBarStyleProgressBar(1)
-        Call modLbl.PutProgressBarMsg("Remote CPU Update :" & vbCrLf & "Reading update data ...")
+        Call modProgressBar.ControlBarStyleProgressBar(STYLE_BLOCKS)
+        Call modLbl.PutProgressBarMsg(UPDATE_MSG_TYPE_RM_CPU & vbCrLf & UPDATE_MSG_READ)
 
         For i = 0 To UBound(ptReadData)
             My.Application.DoEvents()
@@ -335,7 +335,7 @@ e:
 
         On Error GoTo e
         datMax = UBound(ptData(UBound(ptData)).data)
-        ptData(0).size = 32
+        ptData(0).size = RX_EEPROM_PAGE_SIZE
 
         For i = 0 To UBound(strFile)
             Line = strFile(i)
@@ -362,7 +362,7 @@ e:
                     convData(dataCnt) = CInt("&H" & Mid(Line, 10 + j * 2, 2))
                     dataCnt = dataCnt + 1
 
-                    If dataCnt = 32 Then
+                    If dataCnt = RX_EEPROM_PAGE_SIZE Then
                         dataCnt = 0
                         ' Same scheme with 32-byte pages. Example: last byte 0x21F gives a page
                         ' start of 0x21F - 31 = 0x200.
@@ -374,7 +374,7 @@ e:
                         Next
                         ReDim Preserve ptData(UBound(ptData) + 1)
                         ReDim Preserve ptData(UBound(ptData)).data(datMax)
-                        ptData(UBound(ptData)).size = 32
+                        ptData(UBound(ptData)).size = RX_EEPROM_PAGE_SIZE
                     End If
                     allocCnt = allocCnt + 1
                 Next
@@ -407,8 +407,8 @@ e:
 
         On Error GoTo e
         Call modProgressBar.SetProgressBarValue(0)
-        Call modProgressBar.ControlBarStyleProgressBar(1)
-        Call modLbl.PutProgressBarMsg("Channel plan Update :" & vbCrLf & "Writing update data ...")
+        Call modProgressBar.ControlBarStyleProgressBar(STYLE_BLOCKS)
+        Call modLbl.PutProgressBarMsg(UPDATE_MSG_TYPE_CH_PLAN & vbCrLf & UPDATE_MSG_WRITE)
 
         For i = 0 To UBound(tWriteData)
             My.Application.DoEvents()
@@ -432,8 +432,8 @@ e:
 
         On Error GoTo e
         Call modProgressBar.SetProgressBarValue(0)
-        Call modProgressBar.ControlBarStyleProgressBar(1)
-        Call modLbl.PutProgressBarMsg("Channel plan Update :" & vbCrLf & "Reading update data ...")
+        Call modProgressBar.ControlBarStyleProgressBar(STYLE_BLOCKS)
+        Call modLbl.PutProgressBarMsg(UPDATE_MSG_TYPE_CH_PLAN & vbCrLf & UPDATE_MSG_READ)
 
         For i = 0 To UBound(ptReadData)
             My.Application.DoEvents()
@@ -465,7 +465,7 @@ e:
 
         On Error GoTo e
 
-        AplAddress = &HC080000
+        AplAddress = APL_START_ADDRESS
         For j = 2 To UBound(strFile) - 1
             ' If a record at address AC080300 appears, the size is taken from the record just
             ' before it. Otherwise it is taken from the record before the last line.
@@ -563,13 +563,13 @@ e:
                     Else
                         ' Records below 0xC080000 are skipped, so only the application area ends
                         ' up in ptData.
-                        If (address >= &HC080000) Then
+                        If (address >= APL_START_ADDRESS) Then
                             ' A new page starts only when the record jumps more than 16 bytes past
                             ' the previous record's start and lands in a different 1 KB block.
                             ' Otherwise bytes keep filling at Ofs, which counts on from the last
                             ' record and is not taken from the address.
-                            If ((wAddress >= &HC080000) AndAlso (address - wAddress > 16)) Then
-                                If (((address And &HFFFC00) - (wAddress And &HFFFC00)) >= 1024) Then
+                            If ((wAddress >= APL_START_ADDRESS) AndAlso (address - wAddress > 16)) Then
+                                If (((address And APL_ADDRESS_MASK) - (wAddress And APL_ADDRESS_MASK)) >= 1024) Then
                                     Ofs = 0
                                     dOfs = dOfs + 1
                                 End If
@@ -577,7 +577,7 @@ e:
 
                             ' The page address keeps bits 10 to 23 only. Example: 0x0C080410 gives
                             ' 0x080400.
-                            ptData(dOfs).address = address And &HFFFC00
+                            ptData(dOfs).address = address And APL_ADDRESS_MASK
                             lenData = CInt("&H" & Mid(strFile(i), 3, 2))
                             dataLen = lenData - 5
 
@@ -628,16 +628,16 @@ e:
 
         On Error GoTo e
         Call modProgressBar.SetProgressBarValue(0)
-        Call modProgressBar.ControlBarStyleProgressBar(1)
-        Call modLbl.PutProgressBarMsg("MAIN CPU Update :" & vbCrLf & "Erasing old data ...")
+        Call modProgressBar.ControlBarStyleProgressBar(STYLE_BLOCKS)
+        Call modLbl.PutProgressBarMsg(UPDATE_MSG_TYPE_MAIN_CPU & vbCrLf & UPDATE_MSG_ERASE)
 
         ' Erases sectors 8 to 32. The progress divisor 24 maps sector 8 to 0 and sector 32 to 100.
-        For i = 8 To 32
+        For i = START_SECTOR_AREA To END_SECTOR_AREA
             My.Application.DoEvents()
             If CmdMainCpuFlashSectorErase(i) = False Then
                 Exit Function
             End If
-            Call modProgressBar.SetProgressBarValue((i - 8) / (32 - 8) * 100)
+            Call modProgressBar.SetProgressBarValue((i - START_SECTOR_AREA) / (END_SECTOR_AREA - START_SECTOR_AREA) * 100)
         Next
 
         eraseMainCpuAplArea = True
@@ -652,8 +652,8 @@ e:
 
         On Error GoTo e
         Call modProgressBar.SetProgressBarValue(0)
-        Call modProgressBar.ControlBarStyleProgressBar(1)
-        Call modLbl.PutProgressBarMsg("MAIN CPU Update :" & vbCrLf & "Writing update data ...")
+        Call modProgressBar.ControlBarStyleProgressBar(STYLE_BLOCKS)
+        Call modLbl.PutProgressBarMsg(UPDATE_MSG_TYPE_MAIN_CPU & vbCrLf & UPDATE_MSG_WRITE)
 
         For i = 0 To UBound(tWriteData)
             My.Application.DoEvents()
@@ -676,8 +676,8 @@ e:
         On Error GoTo e
 
         Call modProgressBar.SetProgressBarValue(0)
-        Call modProgressBar.ControlBarStyleProgressBar(1)
-        Call modLbl.PutProgressBarMsg("MAIN CPU Update :" & vbCrLf & "Reading update data ...")
+        Call modProgressBar.ControlBarStyleProgressBar(STYLE_BLOCKS)
+        Call modLbl.PutProgressBarMsg(UPDATE_MSG_TYPE_MAIN_CPU & vbCrLf & UPDATE_MSG_READ)
 
         For i = 0 To UBound(ptReadData)
             My.Application.DoEvents()
@@ -706,19 +706,19 @@ e:
         On Error GoTo e
 
         Select Case [type]
-            Case 0
-                lbl = "MAIN CPU Update :"
-            Case 3
-                lbl = "Channel plan Update :"
-            Case 1
-                lbl = "FPGA Update :"
-            Case 2
-                lbl = "Remote CPU Update :"
+            Case VERIFY_MAIN_CPU
+                lbl = UPDATE_MSG_TYPE_MAIN_CPU
+            Case VERIFY_CH_PLAN
+                lbl = UPDATE_MSG_TYPE_CH_PLAN
+            Case VERIFY_FPGA
+                lbl = UPDATE_MSG_TYPE_FPGA
+            Case VERIFY_RM_CPU
+                lbl = UPDATE_MSG_TYPE_RM_CPU
         End Select
 
         Call modProgressBar.SetProgressBarValue(0)
-        Call modProgressBar.ControlBarStyleProgressBar(1)
-        Call modLbl.PutProgressBarMsg(lbl & vbCrLf & "Verifying update data ...")
+        Call modProgressBar.ControlBarStyleProgressBar(STYLE_BLOCKS)
+        Call modLbl.PutProgressBarMsg(lbl & vbCrLf & UPDATE_MSG_VERIFY)
 
         For i = 0 To UBound(tWriteData)
             ' Pages are paired by index. An address mismatch fails the verify before any data is
@@ -753,11 +753,11 @@ e:
         Dim Number As Integer
 
         ReDim wData(0)
-        Number = 255
+        Number = CFG_PAGE_SIZE - 1
 
         On Error GoTo errFpgaCfg
 
-        If modFile.ReadResource(2, strFile) <> True Then
+        If modFile.ReadResource(TYPE_FPGA, strFile) <> True Then
             Exit Function
         End If
 
@@ -790,7 +790,7 @@ e:
             GoTo errFpgaCfg
         End If
 
-        If verifyData(1, ptData, wData) <> True Then
+        If verifyData(VERIFY_FPGA, ptData, wData) <> True Then
             GoTo errFpgaCfg
         End If
 
@@ -809,11 +809,11 @@ errFpgaCfg:
         Dim Number As Integer
 
         ReDim wData(0)
-        Number = 255
+        Number = RM_CPU_PAGE_SIZE - 1
 
         On Error GoTo errRmCpu
 
-        If modFile.ReadResource(3, strFile) <> True Then
+        If modFile.ReadResource(TYPE_RM_CPU, strFile) <> True Then
             Exit Function
         End If
 
@@ -842,7 +842,7 @@ errFpgaCfg:
             GoTo errRmCpu
         End If
 
-        If verifyData(2, ptData, wData) <> True Then
+        If verifyData(VERIFY_RM_CPU, ptData, wData) <> True Then
             GoTo errRmCpu
         End If
 
@@ -863,7 +863,7 @@ errRmCpu:
         Dim Number As Integer
 
         ReDim wData(0)
-        Number = 31
+        Number = RX_EEPROM_PAGE_SIZE - 1
 
         On Error GoTo errChPlan
 
@@ -893,7 +893,7 @@ errRmCpu:
             GoTo errChPlan
         End If
 
-        If verifyData(3, ptData, wData) <> True Then
+        If verifyData(VERIFY_CH_PLAN, ptData, wData) <> True Then
             GoTo errChPlan
         End If
 
@@ -913,7 +913,7 @@ errChPlan:
 
         On Error GoTo errMainCPU
 
-        If modFile.ReadResource(0, strFile) <> True Then
+        If modFile.ReadResource(TYPE_MAIN_CPU, strFile) <> True Then
             Exit Function
         End If
 
@@ -958,7 +958,7 @@ errChPlan:
             GoTo errMainCPU
         End If
 
-        If verifyData(0, ptData, wData) <> True Then
+        If verifyData(VERIFY_MAIN_CPU, ptData, wData) <> True Then
             GoTo errMainCPU
         End If
 
