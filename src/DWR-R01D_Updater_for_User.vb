@@ -40,7 +40,7 @@ Module modBtn
 
         FrmMain.LblIp.Focus()
         If Not CheckIPAddress(FrmMain.MaskedTxtIp.Text) Then
-            intReturnNumber = 128
+            intReturnNumber = MSG_ERR_IPADDRESS
             GoTo PROC_ERR
         Else
             ' The box text is rewritten only after CheckIPAddress accepts it. A rejected entry is
@@ -50,14 +50,14 @@ Module modBtn
 
         Call ControlVisibleBtn(False, False)
 
-        Call PutProgressBarMsg("Now TCP connecting ...")
-        Call ControlBarStyleProgressBar(3)
+        Call PutProgressBarMsg(UPDATE_MSG_TCP_CONECT)
+        Call ControlBarStyleProgressBar(STYLE_MARQUEE)
         Call ControlVisibleProgressBar(True)
 
         If Not ConnectTarget() Then
             Call ControlVisibleBtn(True, True)
             Call ControlVisibleProgressBar(False)
-            intReturnNumber = 140
+            intReturnNumber = MSG_ERR_TARGET
             GoTo PROC_ERR
         End If
 
@@ -66,13 +66,13 @@ Module modBtn
         If Not CheckTarget() Then
             'TCPクローズ処理
             Call DisconnectTarget()
-            intReturnNumber = 140
+            intReturnNumber = MSG_ERR_TARGET
             GoTo PROC_ERR
         End If
 
         'ブード中のため遷移が必要
-        If Not BootEntryJob(0) Then
-            intReturnNumber = 141
+        If Not BootEntryJob(FORM_TYPE_MAIN) Then
+            intReturnNumber = MSG_ERR_UPDATE
             GoTo PROC_ERR
         End If
 
@@ -80,40 +80,40 @@ Module modBtn
         If CheckDestination(intDestinationType) Then
             WriteDestinationType = intDestinationType
         Else
-            intReturnNumber = 141
+            intReturnNumber = MSG_ERR_UPDATE
             GoTo PROC_ERR
         End If
 
         'メインCPU-Fのアップデート
         If Not Update_MainCPU() Then
-            intReturnNumber = 141
+            intReturnNumber = MSG_ERR_UPDATE
             GoTo PROC_ERR
         End If
 
         ''チャンネルプランのアップデート
         If Not Update_Ch_Plan() Then
-            intReturnNumber = 141
+            intReturnNumber = MSG_ERR_UPDATE
             GoTo PROC_ERR
         End If
         ''FPGAアップデートの準備
-        Call PutProgressBarMsg("Now preparing for FPGA Update ...")
-        Call ControlBarStyleProgressBar(3)
+        Call PutProgressBarMsg(UPDATE_MSG_PREPARE_FPGA)
+        Call ControlBarStyleProgressBar(STYLE_MARQUEE)
 
         'FPGAのアップデート
         If Not Update_FPGA() Then
-            intReturnNumber = 141
+            intReturnNumber = MSG_ERR_UPDATE
             GoTo PROC_ERR
         End If
 
         'RM-CPUのアップデート
         If Not Update_Rm_CPU() Then
-            intReturnNumber = 141
+            intReturnNumber = MSG_ERR_UPDATE
             GoTo PROC_ERR
         End If
 
         'ブード処理を抜ける為、リブートが必要
-        If Not RebootJob(0) Then
-            intReturnNumber = 141
+        If Not RebootJob(FORM_TYPE_MAIN) Then
+            intReturnNumber = MSG_ERR_UPDATE
             GoTo PROC_ERR
         End If
 
@@ -124,7 +124,7 @@ Module modBtn
 
         Call ControlVisibleBtn(True, True)
 
-        Call SubMsg(1)
+        Call SubMsg(MSG_COMPLETE)
 
         Call ControlReadOnlyTextBox(False)
 
@@ -158,16 +158,16 @@ PROC_ERR:
 
         ' Puts the unit into self-program mode and reaches it again on a fresh connection. The
         ' command must be acknowledged on the current connection before that connection is closed.
-        ' The reconnect comes after a SoftWait(2) pause. Returns False at the first failing step.
+        ' The reconnect follows SoftWait(WAIT_3SEC). Returns False at the first failing step.
         On Error GoTo PROC_ERR
 
         Call ControlVisibleBtn(False, False)
 
         Call ControlVisibleProgressBar(True)
         Call SetProgressBarValue(0)
-        Call ControlBarStyleProgressBar(3)
+        Call ControlBarStyleProgressBar(STYLE_MARQUEE)
 
-        Call PutProgressBarMsg("Entring to boot loader mode ...")
+        Call PutProgressBarMsg(UPDATE_MSG_ENTER_BOOT)
 
         If Not CmdMainCpuEnterSelfProgram() Then
             GoTo PROC_ERR
@@ -178,10 +178,10 @@ PROC_ERR:
             GoTo PROC_ERR
         End If
 
-        Call SoftWait(2)
+        Call SoftWait(WAIT_3SEC)
 
-        Call PutProgressBarMsg("Now TCP connecting ...")
-        Call ControlBarStyleProgressBar(3)
+        Call PutProgressBarMsg(UPDATE_MSG_TCP_CONECT)
+        Call ControlBarStyleProgressBar(STYLE_MARQUEE)
         ' If this reconnect fails, the function returns False with the old connection already
         ' closed.
         If Not ConnectTarget() Then
@@ -213,9 +213,9 @@ PROC_ERR:
 
         Call ControlVisibleProgressBar(True)
         Call SetProgressBarValue(0)
-        Call ControlBarStyleProgressBar(3)
+        Call ControlBarStyleProgressBar(STYLE_MARQUEE)
 
-        Call PutProgressBarMsg("Now reseting  ...")
+        Call PutProgressBarMsg(UPDATE_MSG_RESET)
 
         ' The reboot request must be acknowledged before the connection is closed below.
         If Not CmdMainCpuRebootRequest() Then
@@ -227,7 +227,7 @@ PROC_ERR:
             GoTo PROC_ERR
         End If
 
-        Call SoftWait(2)
+        Call SoftWait(WAIT_3SEC)
 
         Return True
 

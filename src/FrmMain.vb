@@ -27,7 +27,7 @@ Public Class FrmMain
         If keyState = 1 Then
             ' Cleared so that another debug message needs another Ctrl KeyDown.
             keyState = 0
-            SubMsg(10)
+            SubMsg(MSG_GUI_DETAIL_VERSION)
         End If
     End Sub
 
@@ -40,7 +40,7 @@ Public Class FrmMain
     End Sub
 
     Private Sub GUIVersionToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles GUIVersionToolStripMenuItem.Click
-        SubMsg(0)
+        SubMsg(MSG_GUI_VERSION)
     End Sub
 
     Private Sub TimWait_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TimWait.Tick

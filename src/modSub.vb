@@ -216,7 +216,7 @@ CmpChk:
             strInfo += Chr(bufData(index))
         Next
 
-        If (Mid(strInfo, 12, 2) = "RX") Then
+        If (Mid(strInfo, 12, 2) = strTargetKind) Then
             blRet = True
         Else
             blRet = False

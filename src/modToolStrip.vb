@@ -10,8 +10,8 @@ Module modToolStrip
 
     Public Sub Tl_Gui_Version_Job()
 
-        ' Called when the version entry is chosen; shows message 0.
-        Call SubMsg(0)
+        ' Called when the version entry is chosen; shows the GUI version box.
+        Call SubMsg(MSG_GUI_VERSION)
 
     End Sub
 
