@@ -140,13 +140,13 @@ CheckPackageErr:
         Dim strOctet2 As String = Mid(strIP, 5, 3)
         Dim strOctet3 As String = Mid(strIP, 9, 3)
         Dim strOctet4 As String = Mid(strIP, 13, 3)
-        Dim octvetVal1 As Integer = CInt(strOctet1)
+        Dim octetVal1 As Integer = CInt(strOctet1)
         Dim octetVal2 As Integer = CInt(strOctet2)
         Dim octetVal3 As Integer = CInt(strOctet3)
         Dim octetVal4 As Integer = CInt(strOctet4)
         Dim rtnStr As String
 
-        tmpStr = octvetVal1.ToString("D3") + "." + _
+        tmpStr = octetVal1.ToString("D3") + "." + _
                  octetVal2.ToString("D3") + "." + _
                  octetVal3.ToString("D3") + "." + _
                  octetVal4.ToString("D3")
@@ -322,10 +322,10 @@ DestinationError:
 
     End Function
     Public Function PrevInstance() As Boolean
-        Dim g_instance_name As String = Process.GetCurrentProcess.ProcessName
+        Dim instanceName As String = Process.GetCurrentProcess.ProcessName
         Dim rtnBuf As Boolean = False
         ' The list includes this process, so a count above 1 means another copy is running.
-        If Process.GetProcessesByName(g_instance_name).Length > 1 Then
+        If Process.GetProcessesByName(instanceName).Length > 1 Then
             rtnBuf = True
         End If
         PrevInstance = rtnBuf

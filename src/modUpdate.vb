@@ -15,11 +15,11 @@ Module modUpdate
         Dim j As Integer
         Dim Line As String
         Dim datMax As Integer
-        Dim lenData As Short
+        Dim recType As Short
         Dim convData() As Short
         Dim Address As Integer
         Dim tmpAddress As Integer
-        Dim CnaAddress As Integer
+        Dim dOfs As Integer
         Dim noData As Short
         Dim dataCnt As Integer
         Dim allocCnt As Integer
@@ -34,9 +34,8 @@ Module modUpdate
         For i = 0 To UBound(strFile)
             My.Application.DoEvents()
             Line = strFile(i)
-            ' Positions 8 and 9 hold the record type, not a length.
-            lenData = CInt("&H" & Mid(Line, 8, 2))
-            Select Case lenData
+            recType = CInt("&H" & Mid(Line, 8, 2))
+            Select Case recType
             Case 4 ' ex. :04 0000 0005 f7 : This data give Linear Address for Flash Chip.    : ELA = 0x10000
                 ' The first four hex digits of the data field are the upper 16 address bits.
                 ' Example: 0005 puts pages at 0x50000.
@@ -63,11 +62,11 @@ Module modUpdate
                         ' 0x50000.
                         Address = tmpAddress * &H10000 + allocCnt - 255
                         ptData(UBound(ptData)).address = Address
-                        For CnaAddress = 0 To UBound(convData)
-                            ptData(UBound(ptData)).data(CnaAddress) = convData(CnaAddress)
+                        For dOfs = 0 To UBound(convData)
+                            ptData(UBound(ptData)).data(dOfs) = convData(dOfs)
                             ' Resets the buffer after the copy, so bytes the file does not name
                             ' read &HFF in later pages.
-                            convData(CnaAddress) = &HFF
+                            convData(dOfs) = &HFF
                         Next
                         ReDim Preserve ptData(UBound(ptData) + 1)
                         ReDim Preserve ptData(UBound(ptData)).data(datMax)
@@ -81,9 +80,9 @@ Module modUpdate
                 ' gets written.
                 Address = tmpAddress * &H10000 + allocCnt - dataCnt
                 ptData(UBound(ptData)).address = Address
-                For CnaAddress = 0 To UBound(convData)
-                    ptData(UBound(ptData)).data(CnaAddress) = convData(CnaAddress)
-                    convData(CnaAddress) = &HFF
+                For dOfs = 0 To UBound(convData)
+                    ptData(UBound(ptData)).data(dOfs) = convData(dOfs)
+                    convData(dOfs) = &HFF
                 Next
                 dataCnt = 0
             End Select
@@ -177,7 +176,7 @@ e:
         Dim i As Integer
         Dim j As Integer
         Dim Line As String
-        Dim lenData As Short
+        Dim recType As Short
         Dim noData As Short
         Dim convData() As Short
         Dim Address As Integer
@@ -197,9 +196,9 @@ e:
 
         For i = 0 To UBound(strFile)
             Line = strFile(i)
-            lenData = CInt("&H" & Mid(Line, 8, 2))
+            recType = CInt("&H" & Mid(Line, 8, 2))
 
-            Select Case lenData
+            Select Case recType
             ' The base is the 16-bit segment value times 16. Example: 1000 gives 0x10000. Only
             ' record types 0 and 2 are acted on.
             Case 2 ' ex. :04 0000 02 000001 fa : This data give Extended Segment Address.    : ESA = 0x10
@@ -322,11 +321,11 @@ e:
         Dim j As Integer
         Dim Line As String
         Dim datMax As Integer
-        Dim lenData As Short
+        Dim recType As Short
         Dim convData() As Short
         Dim Address As Integer
         Dim tmpAddress As Integer
-        Dim CnaAddress As Integer
+        Dim dOfs As Integer
         Dim noData As Short
         Dim dataCnt As Integer
         Dim allocCnt As Integer
@@ -339,9 +338,9 @@ e:
 
         For i = 0 To UBound(strFile)
             Line = strFile(i)
-            lenData = CInt("&H" & Mid(Line, 8, 2))
+            recType = CInt("&H" & Mid(Line, 8, 2))
 
-            Select Case lenData
+            Select Case recType
             Case 4 ' ex. :04 0000 0005 f7 : This data give Linear Address for Flash Chip.    : ELA = 0x10000
                 tmpAddress = CInt("&H" & Mid(Line, 10, 4))
                 dataCnt = 0
@@ -368,9 +367,9 @@ e:
                         ' start of 0x21F - 31 = 0x200.
                         Address = tmpAddress * &H10000 + allocCnt - 31
                         ptData(UBound(ptData)).address = Address
-                        For CnaAddress = 0 To UBound(convData)
-                            ptData(UBound(ptData)).data(CnaAddress) = convData(CnaAddress)
-                            convData(CnaAddress) = &HFF
+                        For dOfs = 0 To UBound(convData)
+                            ptData(UBound(ptData)).data(dOfs) = convData(dOfs)
+                            convData(dOfs) = &HFF
                         Next
                         ReDim Preserve ptData(UBound(ptData) + 1)
                         ReDim Preserve ptData(UBound(ptData)).data(datMax)
@@ -381,9 +380,9 @@ e:
             Case 1 ' ex. :00 0000 01 ff : This data inform End of File.
                 Address = tmpAddress * &H10000 + allocCnt - dataCnt
                 ptData(UBound(ptData)).address = Address
-                For CnaAddress = 0 To UBound(convData)
-                    ptData(UBound(ptData)).data(CnaAddress) = convData(CnaAddress)
-                    convData(CnaAddress) = &HFF
+                For dOfs = 0 To UBound(convData)
+                    ptData(UBound(ptData)).data(dOfs) = convData(dOfs)
+                    convData(dOfs) = &HFF
                 Next
 
                 ' When the last address passed 4095, the page just filled is removed from the
