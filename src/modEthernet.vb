@@ -92,12 +92,9 @@ CheckErr:
     ''' </summary>
     Public Function SendEthernetPacket(ByVal sndData() As Byte, ByVal sndSize As Integer, ByRef pRcvData() As Byte, ByRef pRcvSize As Integer) As Boolean
         Dim step1 As Integer = 0
-        Dim rcvSize As Integer
         Dim scnt As Integer = 0
         Dim totalSize As Integer = 0
         Dim rcvOneSize As Integer
-        Dim dummy(2048) As Byte
-        Dim bRet As Boolean
         With objTcpClient
             .SendTimeout = TCP_SEND_TIMEOUT
             .ReceiveTimeout = TCP_RCV_TIMEOUT
@@ -117,7 +114,7 @@ CheckErr:
                         If scnt = GET_RCV_SIZE Then
                             ' Bytes 2 and 3 give the body length, high byte first. For example, 1
                             ' and 4 give 260, so pRcvSize becomes 264.
-                            totalSize = CInt(pRcvData(2) * 256 + pRcvData(3))
+                            totalSize = pRcvData(2) * 256 + pRcvData(3)
                             scnt = 0
                             step1 = 1
                         End If

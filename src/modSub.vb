@@ -108,7 +108,6 @@ CheckPackageErr:
     End Sub
 
     Public Function TrimStrIp(ByVal strIP As String) As String
-        Dim tmpStr As String = ""
         Dim strOct1 As String = Mid(strIP, 1, 3)
         Dim strOct2 As String = Mid(strIP, 5, 3)
         Dim strOct3 As String = Mid(strIP, 9, 3)
@@ -117,17 +116,13 @@ CheckPackageErr:
         Dim octVal2 As Integer = CInt(strOct2)
         Dim octVal3 As Integer = CInt(strOct3)
         Dim octVal4 As Integer = CInt(strOct4)
-        Dim rtnStr As String
 
         strOct1 = CType(octVal1, String)
         strOct2 = CType(octVal2, String)
         strOct3 = CType(octVal3, String)
         strOct4 = CType(octVal4, String)
 
-        tmpStr = strOct1 & "." & strOct2 & "." & strOct3 & "." & strOct4
-        rtnStr = tmpStr
-
-        Return rtnStr
+        Return strOct1 & "." & strOct2 & "." & strOct3 & "." & strOct4
     End Function
 
     ''' <summary>
@@ -135,7 +130,6 @@ CheckPackageErr:
     ''' so 1 becomes "001".
     ''' </summary>
     Public Function ZeroFillStrIp(ByVal strIP As String) As String
-        Dim tmpStr As String = ""
         Dim strOctet1 As String = Mid(strIP, 1, 3)
         Dim strOctet2 As String = Mid(strIP, 5, 3)
         Dim strOctet3 As String = Mid(strIP, 9, 3)
@@ -144,16 +138,11 @@ CheckPackageErr:
         Dim octetVal2 As Integer = CInt(strOctet2)
         Dim octetVal3 As Integer = CInt(strOctet3)
         Dim octetVal4 As Integer = CInt(strOctet4)
-        Dim rtnStr As String
 
-        tmpStr = octetVal1.ToString("D3") + "." + _
+        Return octetVal1.ToString("D3") + "." + _
                  octetVal2.ToString("D3") + "." + _
                  octetVal3.ToString("D3") + "." + _
                  octetVal4.ToString("D3")
-
-        rtnStr = tmpStr
-
-        Return rtnStr
 
     End Function
 

@@ -457,7 +457,6 @@ e:
         Dim j As Integer
         Dim LastAddress As Long
         Dim AplAddress As Long
-        Dim tmpBlock As Integer
 
         i = UBound(strFile)
         getDataSizeFromMotFile = 0
@@ -469,8 +468,7 @@ e:
             ' If a record at address AC080300 appears, the size is taken from the record just
             ' before it. Otherwise it is taken from the record before the last line.
             If Mid(strFile(j), 5, 8) = "AC080300" Then
-                tmpBlock = j
-                i = tmpBlock
+                i = j
                 Exit For
             End If
         Next
@@ -478,7 +476,7 @@ e:
         ' The S-record count field covers 4 address bytes, the data and 1 checksum byte, so
         ' address + count - 5 is one past the last data byte. Example: a record at 0x0C0813F0 with
         ' count 0x15 ends at 0x0C081400.
-        LastAddress = CInt("&H" & Mid(strFile(i - 1), 5, 8)) + CInt(("&H" & Mid(strFile(i - 1), 3, 2))) - 5
+        LastAddress = CInt("&H" & Mid(strFile(i - 1), 5, 8)) + CInt("&H" & Mid(strFile(i - 1), 3, 2)) - 5
 
         ' Number of 1 KB pages from 0xC080000. For an end of 0x0C081400 this is 0x1400 \ 1024 + 1
         ' = 6, one more than needed when the end falls on a page boundary.
