@@ -26,7 +26,7 @@ ReadErr:
     ''' listed here or for any error.
     ''' </summary>
     Public Function ReadResource(ByVal type As Integer, _
-                                 ByRef pStrResource As String()) As Object
+                                 ByRef pStrResource As String()) As Boolean
 
         Dim stResource As String = ""
         Dim bComplete As Boolean = False

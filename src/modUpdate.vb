@@ -10,7 +10,7 @@ Module modUpdate
     ''' Turns Intel HEX lines into 256-byte pages in ptData, which the caller seeds with one
     ''' allocated page. Returns False on any parse error.
     ''' </summary>
-    Private Function makeFpgaCfgData(ByVal strFile() As String, ByRef ptData() As T_DATA)
+    Private Function makeFpgaCfgData(ByVal strFile() As String, ByRef ptData() As T_DATA) As Boolean
         Dim i As Integer
         Dim j As Integer
         Dim Line As String
@@ -172,7 +172,7 @@ e:
     ''' <summary>
     ''' Turns Intel HEX lines into 256-byte pages addressed by page number times 256.
     ''' </summary>
-    Private Function makeRmCpuData(ByVal strFile() As String, ByRef ptData() As T_DATA)
+    Private Function makeRmCpuData(ByVal strFile() As String, ByRef ptData() As T_DATA) As Boolean
         Dim i As Integer
         Dim j As Integer
         Dim Line As String
@@ -316,7 +316,7 @@ e:
     ''' Builds 32-byte pages for the channel plan. A data record starting outside 512 to 8191 fails
     ''' the whole build.
     ''' </summary>
-    Private Function makeChPlanData(ByVal strFile() As String, ByRef ptData() As T_DATA)
+    Private Function makeChPlanData(ByVal strFile() As String, ByRef ptData() As T_DATA) As Boolean
         Dim i As Integer
         Dim j As Integer
         Dim Line As String
@@ -747,10 +747,10 @@ e:
         Dim i As Integer
         Dim wData() As T_DATA
         Dim ptData(0) As T_DATA
-        Dim Number As Integer
+        Dim datMax As Integer
 
         ReDim wData(0)
-        Number = CFG_PAGE_SIZE - 1
+        datMax = CFG_PAGE_SIZE - 1
 
         On Error GoTo errFpgaCfg
 
@@ -758,7 +758,7 @@ e:
             Exit Function
         End If
 
-        ReDim ptData(0).data(Number)
+        ReDim ptData(0).data(datMax)
 
         If makeFpgaCfgData(strFile, ptData) <> True Then
             GoTo errFpgaCfg
@@ -769,7 +769,7 @@ e:
         ReDim wData(UBound(ptData))
 
         For i = 0 To UBound(wData)
-            ReDim wData(i).data(Number)
+            ReDim wData(i).data(datMax)
             wData(i).address = ptData(i).address
         Next
 
@@ -803,10 +803,10 @@ errFpgaCfg:
         Dim i As Integer
         Dim wData() As T_DATA
         Dim ptData(0) As T_DATA
-        Dim Number As Integer
+        Dim datMax As Integer
 
         ReDim wData(0)
-        Number = RM_CPU_PAGE_SIZE - 1
+        datMax = RM_CPU_PAGE_SIZE - 1
 
         On Error GoTo errRmCpu
 
@@ -814,7 +814,7 @@ errFpgaCfg:
             Exit Function
         End If
 
-        ReDim ptData(0).data(Number)
+        ReDim ptData(0).data(datMax)
 
         If makeRmCpuData(strFile, ptData) <> True Then
             GoTo errRmCpu
@@ -823,7 +823,7 @@ errFpgaCfg:
         ReDim wData(UBound(ptData))
 
         For i = 0 To UBound(wData)
-            ReDim wData(i).data(Number)
+            ReDim wData(i).data(datMax)
             wData(i).address = ptData(i).address
         Next
 
@@ -857,10 +857,10 @@ errRmCpu:
         Dim i As Integer
         Dim wData() As T_DATA
         Dim ptData(0) As T_DATA
-        Dim Number As Integer
+        Dim datMax As Integer
 
         ReDim wData(0)
-        Number = RX_EEPROM_PAGE_SIZE - 1
+        datMax = RX_EEPROM_PAGE_SIZE - 1
 
         On Error GoTo errChPlan
 
@@ -868,7 +868,7 @@ errRmCpu:
             Exit Function
         End If
 
-        ReDim ptData(0).data(Number)
+        ReDim ptData(0).data(datMax)
 
         If makeChPlanData(strFile, ptData) <> True Then
             GoTo errChPlan
@@ -877,7 +877,7 @@ errRmCpu:
         ReDim wData(UBound(ptData))
 
         For i = 0 To UBound(wData)
-            ReDim wData(i).data(Number)
+            ReDim wData(i).data(datMax)
             wData(i).address = ptData(i).address
         Next
 
@@ -906,7 +906,7 @@ errChPlan:
         Dim i As Integer
         Dim wData() As T_DATA
         Dim ptData() As T_DATA
-        Dim Number As Integer
+        Dim pageCnt As Integer
 
         On Error GoTo errMainCPU
 
@@ -914,16 +914,16 @@ errChPlan:
             Exit Function
         End If
 
-        Number = getDataSizeFromMotFile(strFile)
+        pageCnt = getDataSizeFromMotFile(strFile)
 
-        If Number = 0 Then
+        If pageCnt = 0 Then
             Exit Function
         End If
 
-        ReDim ptData(Number - 1)
-        ReDim wData(Number - 1)
+        ReDim ptData(pageCnt - 1)
+        ReDim wData(pageCnt - 1)
 
-        For i = 0 To Number - 1
+        For i = 0 To pageCnt - 1
             ReDim ptData(i).data(1023)
             ReDim wData(i).data(1023)
         Next
