@@ -7,7 +7,7 @@ Module Images
     ''' <summary>The image's lines, as modFile.ReadResource gives them to the updates.</summary>
     Public Function Sample(ByVal type As Integer) As String()
         Dim lines() As String = Nothing
-        Assert.True(CBool(modFile.ReadResource(type, lines)))
+        Assert.True(modFile.ReadResource(type, lines))
         Return lines
     End Function
 

@@ -131,9 +131,9 @@ Public Class FramingTests
                                             Dim stream As NetworkStream = client.GetStream()
                                             For Each reply As Byte() In replies
                                                 Dim head(3) As Byte
-                                                ReadFull(stream, head)
+                                                Device.ReadFull(stream, head)
                                                 Dim body(head(2) * 256 + head(3) - 1) As Byte
-                                                ReadFull(stream, body)
+                                                Device.ReadFull(stream, body)
                                                 sent.Add(head.Concat(body).ToArray())
                                                 Dim cuts() As Integer = {0, 2, Math.Min(5, reply.Length), reply.Length}
                                                 For k As Integer = 1 To 3
@@ -156,13 +156,6 @@ Public Class FramingTests
         Assert.True(peer.Wait(10000))
         Return sent
     End Function
-
-    Private Shared Sub ReadFull(ByVal stream As NetworkStream, ByVal buffer() As Byte)
-        Dim count As Integer = 0
-        Do While count < buffer.Length
-            count += stream.Read(buffer, count, buffer.Length - count)
-        Loop
-    End Sub
 
     Private Shared Function Reply(ByVal category As Byte, ByVal command As Byte, ByVal status As Byte, ByVal data() As Byte) As Byte()
         Dim length As Integer = 3 + data.Length

@@ -85,7 +85,7 @@ Public Class Device
         End Using
     End Sub
 
-    Private Shared Function ReadFull(ByVal stream As NetworkStream, ByVal buffer() As Byte) As Boolean
+    Public Shared Function ReadFull(ByVal stream As NetworkStream, ByVal buffer() As Byte) As Boolean
         Dim count As Integer = 0
         Do While count < buffer.Length
             Dim n As Integer = stream.Read(buffer, count, buffer.Length - count)
